@@ -16,6 +16,7 @@ Public Class SplashForm
         If File.Exists(fileSplash) Then
             Dim immagine = Image.FromFile(fileSplash)
             BackgroundImage = immagine
+            AddHandler Disposed, Sub() immagine.Dispose()
             BackgroundImageLayout = ImageLayout.Stretch
         Else
             Controls.Add(New Label() With {
