@@ -18,7 +18,7 @@ Public Class MainForm
         Font = New Font("Segoe UI", 10)
 
         ' Struttura principale: l'intestazione occupa SEMPRE lo stesso spazio.
-        Dim barraUno As New TableLayoutPanel() With {
+        Dim headerPanel As New TableLayoutPanel() With {
             .Dock = DockStyle.Top,
             .Height = 132,
             .ColumnCount = 1,
@@ -28,8 +28,8 @@ Public Class MainForm
         }
         ' The title takes a fixed 66 px row and the command bar gets the remainder of the 132 px
         ' header.
-        barraUno.RowStyles.Add(New RowStyle(SizeType.Absolute, 66S))
-        barraUno.RowStyles.Add(New RowStyle(SizeType.Percent, 100S))
+        headerPanel.RowStyles.Add(New RowStyle(SizeType.Absolute, 66S))
+        headerPanel.RowStyles.Add(New RowStyle(SizeType.Percent, 100S))
 
         Dim title As New Label() With {
             .Text = "TRANSPORTATION OPTIMIZER 1.0  |  Metodo del trasporto",
@@ -39,19 +39,19 @@ Public Class MainForm
             .ForeColor = gold
         }
 
-        barraUno.Controls.Add(title, 0, 0)
+        headerPanel.Controls.Add(title, 0, 0)
 
-        Dim [structure] As New TableLayoutPanel() With {
+        Dim contentPanel As New TableLayoutPanel() With {
             .Dock = DockStyle.Fill,
             .ColumnCount = 2,
             .RowCount = 1,
             .Padding = New Padding(12),
             .BackColor = navy
         }
-        [structure].ColumnStyles.Add(New ColumnStyle(SizeType.Percent, 52S))
-        [structure].ColumnStyles.Add(New ColumnStyle(SizeType.Percent, 48S))
+        contentPanel.ColumnStyles.Add(New ColumnStyle(SizeType.Percent, 52S))
+        contentPanel.ColumnStyles.Add(New ColumnStyle(SizeType.Percent, 48S))
 
-        Dim barra As New TableLayoutPanel() With {
+        Dim rootPanel As New TableLayoutPanel() With {
             .Dock = DockStyle.Fill,
             .ColumnCount = 1,
             .RowCount = 2,
@@ -59,18 +59,18 @@ Public Class MainForm
             .Padding = New Padding(0),
             .BackColor = navy
         }
-        ' This 132 px row must match barraUno.Height so the header keeps the same space whatever
+        ' This 132 px row must match headerPanel.Height so the header keeps the same space whatever
         ' the window size.
-        barra.RowStyles.Add(New RowStyle(SizeType.Absolute, 132S))
-        barra.RowStyles.Add(New RowStyle(SizeType.Percent, 100S))
+        rootPanel.RowStyles.Add(New RowStyle(SizeType.Absolute, 132S))
+        rootPanel.RowStyles.Add(New RowStyle(SizeType.Percent, 100S))
 
         ' Switching from Top to Fill lets the header fill its table cell; the 132 px height now
         ' comes from the outer row.
-        barraUno.Dock = DockStyle.Fill
-        [structure].Dock = DockStyle.Fill
-        barra.Controls.Add(barraUno, 0, 0)
-        barra.Controls.Add([structure], 0, 1)
-        Controls.Add(barra)
+        headerPanel.Dock = DockStyle.Fill
+        contentPanel.Dock = DockStyle.Fill
+        rootPanel.Controls.Add(headerPanel, 0, 0)
+        rootPanel.Controls.Add(contentPanel, 0, 1)
+        Controls.Add(rootPanel)
 
         Dim leftPanel As New TableLayoutPanel() With {
             .Dock = DockStyle.Fill,
@@ -85,7 +85,7 @@ Public Class MainForm
         leftPanel.RowStyles.Add(New RowStyle(SizeType.Percent, 20S))
         leftPanel.RowStyles.Add(New RowStyle(SizeType.Absolute, 34S))
         leftPanel.RowStyles.Add(New RowStyle(SizeType.Percent, 20S))
-        [structure].Controls.Add(leftPanel, 0, 0)
+        contentPanel.Controls.Add(leftPanel, 0, 0)
 
         ' La barra dei comandi resta sempre visibile.
         Dim commandBar As New FlowLayoutPanel() With {
@@ -130,7 +130,7 @@ Public Class MainForm
         commandBar.Controls.Add(exampleButton)
         commandBar.Controls.Add(solveButton)
 
-        barraUno.Controls.Add(commandBar, 0, 1)
+        headerPanel.Controls.Add(commandBar, 0, 1)
 
         leftPanel.Controls.Add(MakeLabel("COSTI UNITARI (righe = origini; colonne = destinazioni)"), 0, 0)
         SetupGrid(costsGrid)
@@ -153,7 +153,7 @@ Public Class MainForm
         rightPanel.RowStyles.Add(New RowStyle(SizeType.Percent, 60S))
         rightPanel.RowStyles.Add(New RowStyle(SizeType.Absolute, 38S))
         rightPanel.RowStyles.Add(New RowStyle(SizeType.Percent, 40S))
-        [structure].Controls.Add(rightPanel, 1, 0)
+        contentPanel.Controls.Add(rightPanel, 1, 0)
 
         rightPanel.Controls.Add(MakeLabel("PIANO OTTIMO DI SPEDIZIONE"), 0, 0)
         SetupGrid(allocationGrid)
