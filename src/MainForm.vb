@@ -350,25 +350,25 @@ Public Class MainForm
             Dim result = TransportMath.Solve(cost, supply, demand)
             ' These lengths can be one more than m or n when a dummy node is added. The dummy is
             ' then the last row or column.
-            Dim realOrigins = result.BalancedSupply.Length
-            Dim realDest = result.BalancedDemand.Length
+            Dim balancedOrigins = result.BalancedSupply.Length
+            Dim balancedDestinations = result.BalancedDemand.Length
 
             allocationGrid.Columns.Clear()
             allocationGrid.Rows.Clear()
 
-            For j = 0 To realDest - 1
+            For j = 0 To balancedDestinations - 1
                 allocationGrid.Columns.Add(
                     "d" & j.ToString(),
-                    If(result.IsDummyDestination AndAlso j = realDest - 1, "FITTIZIA", "D" & (j + 1).ToString()))
+                    If(result.IsDummyDestination AndAlso j = balancedDestinations - 1, "FITTIZIA", "D" & (j + 1).ToString()))
             Next
 
-            allocationGrid.Rows.Add(realOrigins)
+            allocationGrid.Rows.Add(balancedOrigins)
 
-            For i = 0 To realOrigins - 1
+            For i = 0 To balancedOrigins - 1
                 allocationGrid.Rows(i).HeaderCell.Value =
-                    If(result.IsDummyOrigin AndAlso i = realOrigins - 1, "FITTIZIA", "O" & (i + 1).ToString())
+                    If(result.IsDummyOrigin AndAlso i = balancedOrigins - 1, "FITTIZIA", "O" & (i + 1).ToString())
 
-                For j = 0 To realDest - 1
+                For j = 0 To balancedDestinations - 1
                     ' Shows up to three decimals and drops trailing zeros.
                     allocationGrid.Rows(i).Cells(j).Value = result.Allocation(i, j).ToString("0.###", Globalization.CultureInfo.CurrentCulture)
                 Next
@@ -377,7 +377,7 @@ Public Class MainForm
             info.Text =
                 "METODO DEL TRASPORTO — SOLUZIONE OTTIMA" & vbCrLf &
                 "----------------------------------------" & vbCrLf &
-                "Origini: " & realOrigins.ToString() & "   Destinazioni: " & realDest.ToString() & vbCrLf &
+                "Origini: " & balancedOrigins.ToString() & "   Destinazioni: " & balancedDestinations.ToString() & vbCrLf &
                 "Offerta totale: " & supply.Sum().ToString("0.###") & vbCrLf &
                 "Domanda totale: " & demand.Sum().ToString("0.###") & vbCrLf &
                 "Costo angolo nord-ovest: " & result.NorthWestCost.ToString("N2") & vbCrLf &
