@@ -28,8 +28,8 @@ Public Class MainForm
         }
         ' The title takes a fixed 66 px row and the command bar gets the remainder of the 132 px
         ' header.
-        headerPanel.RowStyles.Add(New RowStyle(SizeType.Absolute, 66S))
-        headerPanel.RowStyles.Add(New RowStyle(SizeType.Percent, 100S))
+        headerPanel.RowStyles.Add(New RowStyle(SizeType.Absolute, 66))
+        headerPanel.RowStyles.Add(New RowStyle(SizeType.Percent, 100))
 
         Dim title As New Label() With {
             .Text = "TRANSPORTATION OPTIMIZER 1.0  |  Metodo del trasporto",
@@ -48,8 +48,8 @@ Public Class MainForm
             .Padding = New Padding(12),
             .BackColor = navy
         }
-        contentPanel.ColumnStyles.Add(New ColumnStyle(SizeType.Percent, 52S))
-        contentPanel.ColumnStyles.Add(New ColumnStyle(SizeType.Percent, 48S))
+        contentPanel.ColumnStyles.Add(New ColumnStyle(SizeType.Percent, 52))
+        contentPanel.ColumnStyles.Add(New ColumnStyle(SizeType.Percent, 48))
 
         Dim rootPanel As New TableLayoutPanel() With {
             .Dock = DockStyle.Fill,
@@ -61,8 +61,8 @@ Public Class MainForm
         }
         ' This 132 px row must match headerPanel.Height so the header keeps the same space whatever
         ' the window size.
-        rootPanel.RowStyles.Add(New RowStyle(SizeType.Absolute, 132S))
-        rootPanel.RowStyles.Add(New RowStyle(SizeType.Percent, 100S))
+        rootPanel.RowStyles.Add(New RowStyle(SizeType.Absolute, 132))
+        rootPanel.RowStyles.Add(New RowStyle(SizeType.Percent, 100))
 
         ' Switching from Top to Fill lets the header fill its table cell; the 132 px height now
         ' comes from the outer row.
@@ -79,12 +79,12 @@ Public Class MainForm
             .Padding = New Padding(8),
             .BackColor = navy
         }
-        leftPanel.RowStyles.Add(New RowStyle(SizeType.Absolute, 34S))
-        leftPanel.RowStyles.Add(New RowStyle(SizeType.Percent, 60S))
-        leftPanel.RowStyles.Add(New RowStyle(SizeType.Absolute, 34S))
-        leftPanel.RowStyles.Add(New RowStyle(SizeType.Percent, 20S))
-        leftPanel.RowStyles.Add(New RowStyle(SizeType.Absolute, 34S))
-        leftPanel.RowStyles.Add(New RowStyle(SizeType.Percent, 20S))
+        leftPanel.RowStyles.Add(New RowStyle(SizeType.Absolute, 34))
+        leftPanel.RowStyles.Add(New RowStyle(SizeType.Percent, 60))
+        leftPanel.RowStyles.Add(New RowStyle(SizeType.Absolute, 34))
+        leftPanel.RowStyles.Add(New RowStyle(SizeType.Percent, 20))
+        leftPanel.RowStyles.Add(New RowStyle(SizeType.Absolute, 34))
+        leftPanel.RowStyles.Add(New RowStyle(SizeType.Percent, 20))
         contentPanel.Controls.Add(leftPanel, 0, 0)
 
         ' La barra dei comandi resta sempre visibile.
@@ -149,10 +149,10 @@ Public Class MainForm
             .Padding = New Padding(8),
             .BackColor = navy
         }
-        rightPanel.RowStyles.Add(New RowStyle(SizeType.Absolute, 38S))
-        rightPanel.RowStyles.Add(New RowStyle(SizeType.Percent, 60S))
-        rightPanel.RowStyles.Add(New RowStyle(SizeType.Absolute, 38S))
-        rightPanel.RowStyles.Add(New RowStyle(SizeType.Percent, 40S))
+        rightPanel.RowStyles.Add(New RowStyle(SizeType.Absolute, 38))
+        rightPanel.RowStyles.Add(New RowStyle(SizeType.Percent, 60))
+        rightPanel.RowStyles.Add(New RowStyle(SizeType.Absolute, 38))
+        rightPanel.RowStyles.Add(New RowStyle(SizeType.Percent, 40))
         contentPanel.Controls.Add(rightPanel, 1, 0)
 
         rightPanel.Controls.Add(MakeLabel("PIANO OTTIMO DI SPEDIZIONE"), 0, 0)
